@@ -96,28 +96,28 @@ Public Class Form1
                 ' overflow in AddBlog reports the error and skips only this blog. Its folder may
                 ' already exist by then.
                 Try
-                    Directory.CreateDirectory(HomeDir & "\data\" & BNode.Attributes.Item("Name").Value)
-                    If BNode.Attributes.Item("Type").Value = "WordPress" Then
-                        AddBlog(BNode.Attributes.Item("Name").Value, _
+                    Directory.CreateDirectory(HomeDir & "\data\" & BNode.Attributes.ItemOf("Name").Value)
+                    If BNode.Attributes.ItemOf("Type").Value = "WordPress" Then
+                        AddBlog(BNode.Attributes.ItemOf("Name").Value, _
                                 "WordPress", _
-                                BNode.Attributes.Item("BlogURL").Value, _
-                                BNode.Attributes.Item("User").Value, _
-                                BNode.Attributes.Item("Pass").Value, _
-                                CInt(BNode.Attributes.Item("Interval").Value))
+                                BNode.Attributes.ItemOf("BlogURL").Value, _
+                                BNode.Attributes.ItemOf("User").Value, _
+                                BNode.Attributes.ItemOf("Pass").Value, _
+                                CInt(BNode.Attributes.ItemOf("Interval").Value))
                         ' Categories are copied only for WordPress blogs. A Type other than
                         ' WordPress or Blogger gets a folder but no entry.
-                        CopyCats(BNode.Attributes.Item("Name").Value)
-                    ElseIf BNode.Attributes.Item("Type").Value = "Blogger" Then
-                        AddBlog(BNode.Attributes.Item("Name").Value, _
+                        CopyCats(BNode.Attributes.ItemOf("Name").Value)
+                    ElseIf BNode.Attributes.ItemOf("Type").Value = "Blogger" Then
+                        AddBlog(BNode.Attributes.ItemOf("Name").Value, _
                                 "Blogger", _
-                                BNode.Attributes.Item("BlogURL").Value, _
-                                BNode.Attributes.Item("User").Value, _
-                                BNode.Attributes.Item("Pass").Value, _
-                                CInt(BNode.Attributes.Item("Interval").Value), _
-                                BNode.Attributes.Item("FtpServer").Value, _
-                                BNode.Attributes.Item("FtpUser").Value, _
-                                BNode.Attributes.Item("FtpPass").Value, _
-                                BNode.Attributes.Item("FtpFolder").Value)
+                                BNode.Attributes.ItemOf("BlogURL").Value, _
+                                BNode.Attributes.ItemOf("User").Value, _
+                                BNode.Attributes.ItemOf("Pass").Value, _
+                                CInt(BNode.Attributes.ItemOf("Interval").Value), _
+                                BNode.Attributes.ItemOf("FtpServer").Value, _
+                                BNode.Attributes.ItemOf("FtpUser").Value, _
+                                BNode.Attributes.ItemOf("FtpPass").Value, _
+                                BNode.Attributes.ItemOf("FtpFolder").Value)
                     End If
                 Catch ex As Exception
                     MsgBox(ex.Message)
@@ -133,7 +133,7 @@ Public Class Form1
                 Try
                     ' Each feed folder sits under its blog's folder by name. CreateDirectory also
                     ' creates missing parents, so a feed is written even if its blog was skipped.
-                    Dim Dir As String = HomeDir & "\data\" & FNode.Attributes.Item("BlogName").Value & "\" & FNode.Attributes.Item("Name").Value
+                    Dim Dir As String = HomeDir & "\data\" & FNode.Attributes.ItemOf("BlogName").Value & "\" & FNode.Attributes.ItemOf("Name").Value
 
                     ' As a precaution we create a blank posts items file
                     ' instead of deleting the posted party. We may wanna
@@ -148,43 +148,43 @@ Public Class Form1
                     "</Items>")
 
                     ' Next we create a template so the user may add their own watermark / link etc.
-                    If CBool(FNode.Attributes.Item("LinkBack").Value) = True Then
+                    If CBool(FNode.Attributes.ItemOf("LinkBack").Value) = True Then
                         File.WriteAllText(Dir & "\PosTemplate.txt", _
                         "{article-content}" & vbNewLine & _
                     "<p><a href=""{original-link}"" target=""_blank"" rel=""nofollow"">View the original article here</a></p>")
-                    ElseIf CBool(FNode.Attributes.Item("LinkBack").Value) = False Then
+                    ElseIf CBool(FNode.Attributes.ItemOf("LinkBack").Value) = False Then
                         File.WriteAllText(Dir & "\PosTemplate.txt", _
                         "{article-content}")
                     End If
 
                     ' An unrecognised Extract value leaves the folder and files in place but adds
                     ' no Feed entry.
-                    If FNode.Attributes.Item("Extract").Value = "Proprietary" Then
-                        AddFeed(FNode.Attributes.Item("Name").Value, _
-                                FNode.Attributes.Item("BlogName").Value, _
-                                FNode.Attributes.Item("FeedURL").Value, _
+                    If FNode.Attributes.ItemOf("Extract").Value = "Proprietary" Then
+                        AddFeed(FNode.Attributes.ItemOf("Name").Value, _
+                                FNode.Attributes.ItemOf("BlogName").Value, _
+                                FNode.Attributes.ItemOf("FeedURL").Value, _
                                 "Proprietary", _
-                                FNode.Attributes.Item("Remove").Value, _
-                                FNode.Attributes.Item("Category").Value, _
-                                FNode.Attributes.Item("Translate").Value)
-                    ElseIf FNode.Attributes.Item("Extract").Value = "Between" Then
-                        AddFeed(FNode.Attributes.Item("Name").Value, _
-                                FNode.Attributes.Item("BlogName").Value, _
-                                FNode.Attributes.Item("FeedURL").Value, _
+                                FNode.Attributes.ItemOf("Remove").Value, _
+                                FNode.Attributes.ItemOf("Category").Value, _
+                                FNode.Attributes.ItemOf("Translate").Value)
+                    ElseIf FNode.Attributes.ItemOf("Extract").Value = "Between" Then
+                        AddFeed(FNode.Attributes.ItemOf("Name").Value, _
+                                FNode.Attributes.ItemOf("BlogName").Value, _
+                                FNode.Attributes.ItemOf("FeedURL").Value, _
                                 "Between", _
-                                FNode.Attributes.Item("Remove").Value, _
-                                FNode.Attributes.Item("Category").Value, _
-                                FNode.Attributes.Item("Translate").Value, _
-                                FNode.Attributes.Item("TxtStart").Value, _
-                                FNode.Attributes.Item("TxtEnd").Value)
-                    ElseIf FNode.Attributes.Item("Extract").Value = "FullText" Then
-                        AddFeed(FNode.Attributes.Item("Name").Value, _
-                                FNode.Attributes.Item("BlogName").Value, _
-                                FNode.Attributes.Item("FeedURL").Value, _
+                                FNode.Attributes.ItemOf("Remove").Value, _
+                                FNode.Attributes.ItemOf("Category").Value, _
+                                FNode.Attributes.ItemOf("Translate").Value, _
+                                FNode.Attributes.ItemOf("TxtStart").Value, _
+                                FNode.Attributes.ItemOf("TxtEnd").Value)
+                    ElseIf FNode.Attributes.ItemOf("Extract").Value = "FullText" Then
+                        AddFeed(FNode.Attributes.ItemOf("Name").Value, _
+                                FNode.Attributes.ItemOf("BlogName").Value, _
+                                FNode.Attributes.ItemOf("FeedURL").Value, _
                                 "FullText", _
-                                FNode.Attributes.Item("Remove").Value, _
-                                FNode.Attributes.Item("Category").Value, _
-                                FNode.Attributes.Item("Translate").Value)
+                                FNode.Attributes.ItemOf("Remove").Value, _
+                                FNode.Attributes.ItemOf("Category").Value, _
+                                FNode.Attributes.ItemOf("Translate").Value)
                     End If
                 Catch ex As Exception
                     MsgBox(ex.Message)
@@ -329,10 +329,10 @@ Public Class Form1
             For Each node In nodes
                 ' The comparison is exact and case-sensitive. A name differing only in case gets
                 ' no categories.
-                If node.Attributes.Item("Name").Value = BlogName Then
+                If node.Attributes.ItemOf("Name").Value = BlogName Then
                     BlogCatNode = CatDoc.CreateElement("Blog")
                     BlogCatNode.Attributes.Append(CatDoc.CreateAttribute("Category"))
-                    BlogCatNode.Attributes.GetNamedItem("Category").InnerText = node.Attributes.Item("Category").Value
+                    BlogCatNode.Attributes.GetNamedItem("Category").InnerText = node.Attributes.ItemOf("Category").Value
                     CatDoc.DocumentElement.AppendChild(BlogCatNode)
                 End If
             Next
