@@ -58,6 +58,7 @@ Public Class Form1
             Else
                 MsgBox("Could not find the data folder. Please check if your in the right folder or contact: support@helpdesk.example")
                 Me.Close()
+                Exit Sub
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
