@@ -62,6 +62,8 @@ Public Class Form1
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            ' The backup did not finish, so nothing may be written into the data folder.
+            Exit Sub
         End Try
 
         Dim OldDoc As New XmlDocument
@@ -215,6 +217,12 @@ Public Class Form1
             Me.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
+            ' An upgrade that ended before its marker puts the original data back, so the next run
+            ' starts again from it and does not delete data.bkp, its only copy.
+            If Not File.Exists(HomeDir & "\data\CashLinks.dat") Then
+                Directory.Delete(HomeDir & "\data", True)
+                Directory.Move(HomeDir & "\data.bkp", HomeDir & "\data")
+            End If
         End Try
 
     End Sub

@@ -102,6 +102,23 @@ Public Class UpgradeTests
     End Sub
 
     <Fact>
+    Public Sub FailedUpgradeLeavesTheOldDataInPlace()
+        Const damaged As String = "<Blogs><Blog Name=""Wp"""
+        Write("data/MyBlogs.txt", damaged)
+        Write("data.bkp", "a file, so data\ cannot be moved there")
+
+        Run()
+
+        Assert.Equal(damaged, Read("data/MyBlogs.txt"))
+
+        File.Delete(Path.Combine(HomeDir, "data.bkp"))
+        Run()
+
+        Assert.Equal(damaged, Read("data/MyBlogs.txt"))
+        Assert.False(Exists("data.bkp"))
+    End Sub
+
+    <Fact>
     Public Sub RunAfterAnUpgradeStartsTheApplicationAndChangesNothing()
         Write("data/MyBlogs.txt", "new layout")
         Write("data/CashLinks.dat", "marker")
