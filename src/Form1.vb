@@ -207,10 +207,7 @@ Public Class Form1
              "</Items>")
             ProgressBar1.Value = 100
             Me.Refresh()
-            ' MsgBox returns a MsgBoxResult. CInt lets it be compared with vbYes under Option
-            ' Strict.
-            Dim yn As Integer = CInt(MsgBox("Database upgrade complete! Would you like to start the new application now?", MsgBoxStyle.YesNo))
-            If yn = vbYes Then
+            If MsgBox("Database upgrade complete! Would you like to start the new application now?", MsgBoxStyle.YesNo) = vbYes Then
                 Process.Start(HomeDir & "\Auto Blogging.exe")
             End If
 
